@@ -341,10 +341,10 @@ Public Class List
 
     <WebMethod(Description:="Get the header text for a List.")> _
     Public Function GetHeader(ByVal Postoffice As String, ByVal ListName As String) As String
-        Dim retVal As Long
+        Dim retVal As String
         Dim listObject As New cylatia.administration.list
 
-        retVal = CLng(listObject.GetHeader(Postoffice, ListName))
+        retVal = listObject.GetHeader(Postoffice, ListName)
 
         listObject = Nothing
         Return CStr(retVal)
@@ -352,10 +352,10 @@ Public Class List
 
     <WebMethod(Description:="Get the footer text for a List.")> _
     Public Function GetFooter(ByVal Postoffice As String, ByVal ListName As String) As String
-        Dim retVal As Long
+        Dim retVal As String
         Dim listObject As New cylatia.administration.list
 
-        retVal = CLng(listObject.GetFooter(Postoffice, ListName))
+        retVal = listObject.GetFooter(Postoffice, ListName)
 
         listObject = Nothing
         Return CStr(retVal)
