@@ -1,0 +1,1 @@
+<%@ Application Inherits="CylaTia.Web.IIS.Global" %>
