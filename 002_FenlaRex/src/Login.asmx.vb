@@ -125,6 +125,7 @@ Public Class Login
                 End If
 
                 itemObject.Account = PostOffice
+                itemObject.Description = ""
                 itemObject.LastAttempt = (-1)
                 itemObject.LastSuccessfulLogin = (-1)
                 itemObject.LoginAttempts = (-1)
