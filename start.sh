@@ -44,7 +44,7 @@ CONF
 fastcgi-mono-server4 --applications="/:$top/001_CylaTiaWebIIS/src,/WebServices:$top/002_FenlaRex/src" \
     --socket="tcp:127.0.0.1:$BACKEND_FASTCGI_PORT" > "$BACKEND_RUN/fastcgi.log" 2>&1 < /dev/null &
 echo $! > "$BACKEND_RUN/fastcgi.pid"
-for i in $(seq 100); do
+for i in $(seq 300); do
     (exec 3<>"/dev/tcp/127.0.0.1/$BACKEND_FASTCGI_PORT") 2>/dev/null && break
     sleep 0.2
 done

@@ -52,27 +52,26 @@ Public Class List
 
     ''' <summary>The header text is the list's header annotation, which EditList sets too.</summary>
     Public Function GetHeader(ByVal Postoffice As String, ByVal ListName As String) As String
-        Me.AccountName = Postoffice
-        Me.ListName = ListName
-        Return GetExtra("HeaderAnnotation", "")
+        Return Named(Postoffice, ListName).GetExtra("HeaderAnnotation", "")
     End Function
 
     Public Function GetFooter(ByVal Postoffice As String, ByVal ListName As String) As String
-        Me.AccountName = Postoffice
-        Me.ListName = ListName
-        Return GetExtra("FooterAnnotation", "")
+        Return Named(Postoffice, ListName).GetExtra("FooterAnnotation", "")
     End Function
 
     Public Function SetHeader(ByVal Postoffice As String, ByVal ListName As String, ByVal ListHeader As String) As Long
-        Me.AccountName = Postoffice
-        Me.ListName = ListName
-        Return EditItem("HeaderAnnotation", ListHeader)
+        Return Named(Postoffice, ListName).EditItem("HeaderAnnotation", ListHeader)
     End Function
 
     Public Function SetFooter(ByVal Postoffice As String, ByVal ListName As String, ByVal ListFooter As String) As Long
+        Return Named(Postoffice, ListName).EditItem("FooterAnnotation", ListFooter)
+    End Function
+
+    ''' <summary>This object, set to find the named list.</summary>
+    Private Function Named(ByVal Postoffice As String, ByVal ListName As String) As List
         Me.AccountName = Postoffice
         Me.ListName = ListName
-        Return EditItem("FooterAnnotation", ListFooter)
+        Return Me
     End Function
 
 End Class

@@ -71,32 +71,31 @@ Public Class Mailbox
     End Function
 
     Public Function GetAutoSignatureStatus(ByVal Postoffice As String, ByVal MailboxName As String) As Long
-        Me.Postoffice = Postoffice
-        Me.MailboxName = MailboxName
-        Return CLng(GetExtra("AutoSignatureStatus", "0"))
+        Return CLng(Named(Postoffice, MailboxName).GetExtra("AutoSignatureStatus", "0"))
     End Function
 
     Public Function SetAutoSignatureStatus(ByVal Postoffice As String, ByVal MailboxName As String, ByVal Status As Long) As Long
-        Me.Postoffice = Postoffice
-        Me.MailboxName = MailboxName
-        Return EditItem("AutoSignatureStatus", Status)
+        Return Named(Postoffice, MailboxName).EditItem("AutoSignatureStatus", Status)
     End Function
 
     Public Function GetSignature(ByVal Postoffice As String, ByVal MailboxName As String) As String
-        Me.Postoffice = Postoffice
-        Me.MailboxName = MailboxName
-        Return GetExtra("Signature", "")
+        Return Named(Postoffice, MailboxName).GetExtra("Signature", "")
     End Function
 
     Public Function SetSignature(ByVal Postoffice As String, ByVal MailboxName As String, ByVal Signature As String) As Long
-        Me.Postoffice = Postoffice
-        Me.MailboxName = MailboxName
-        Return EditItem("Signature", Signature)
+        Return Named(Postoffice, MailboxName).EditItem("Signature", Signature)
     End Function
 
     ''' <summary>A named text kept with the mailbox (such as DisplayName or ReplyAddress), or DefaultValue.</summary>
     Public Function GetMailboxStringValue(ByVal Name As String, ByVal DefaultValue As String) As String
         Return GetExtra(Name, DefaultValue)
+    End Function
+
+    ''' <summary>This object, set to find the named mailbox.</summary>
+    Private Function Named(ByVal Postoffice As String, ByVal MailboxName As String) As Mailbox
+        Me.Postoffice = Postoffice
+        Me.MailboxName = MailboxName
+        Return Me
     End Function
 
 End Class

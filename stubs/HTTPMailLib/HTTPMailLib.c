@@ -40,7 +40,7 @@ static const char *Header(const char *Head, const char *Name, int *Length)
 static void *RaiseEvent(void *Argument)
 {
     struct Event *Event = Argument;
-    usleep(300000);
+    usleep(500000);
     Event->Handler(Event->Id);
     free(Event);
     return NULL;
