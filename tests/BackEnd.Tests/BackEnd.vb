@@ -83,12 +83,12 @@ Public Class BackEnd
     ''' <summary>Calls a web method over SOAP as the SYSADMIN login; Args are pairs of a parameter name and its value.</summary>
     Public Function Soap(ByVal Service As String, ByVal Method As String, ByVal ParamArray Args() As Object) As XElement
         Dim Ns As XNamespace = Namespaces(Service)
-        Dim Soap12 As XNamespace = "http://schemas.xmlsoap.org/soap/envelope/"
+        Dim Soap11 As XNamespace = "http://schemas.xmlsoap.org/soap/envelope/"
         Dim Call_ As New XElement(Ns + Method)
         For i As Integer = 0 To Args.Length - 2 Step 2
             Call_.Add(New XElement(Ns + CStr(Args(i)), Args(i + 1)))
         Next
-        Dim Content As New StringContent(New XElement(Soap12 + "Envelope", New XElement(Soap12 + "Body", Call_)).ToString(), Encoding.UTF8, "text/xml")
+        Dim Content As New StringContent(New XElement(Soap11 + "Envelope", New XElement(Soap11 + "Body", Call_)).ToString(), Encoding.UTF8, "text/xml")
         Content.Headers.Add("SOAPAction", """" & Ns.NamespaceName & "/" & Method & """")
         Dim Reply As String = Send(HttpMethod.Post, "WebServices/" & Service & ".asmx", Content, "admin@example:secret").Content.ReadAsStringAsync().Result
         Return XElement.Parse(Reply).Descendants(Ns + (Method & "Response")).Single()
