@@ -20,13 +20,16 @@ Public Class AsyncRequestManager
         Alias "FreeHTTPResponse" (ByVal Request As IntPtr) As Integer
 
     Private Shared _instance As AsyncRequestManager = Nothing
+    Private Shared InstanceLock As New Object
 
     Public Shared Function getInstance() As AsyncRequestManager
 
-        ' Created lazily; every pending request lives in this one instance's dictionary.
-        If _instance Is Nothing Then
-            _instance = New AsyncRequestManager
-        End If
+        ' Created lazily, under a lock, so every pending request lives in this one instance's dictionary.
+        SyncLock InstanceLock
+            If _instance Is Nothing Then
+                _instance = New AsyncRequestManager
+            End If
+        End SyncLock
         Return _instance
     End Function
 
@@ -139,8 +142,15 @@ Public Class AsyncHttpRequest
     End Sub
 
     Private Sub ProcessAsyncHttpRequest(ByVal _State_NotUsed As Object)
-        Me.RequestState = New AsyncHttpRequestState(AssembleRequestString(Context), 0)
-        ProcessRequest(Context, Me.RequestState)
+        ' A failure here leaves an empty state, so the request is still completed, with a 500.
+        Try
+            Me.RequestState = New AsyncHttpRequestState(AssembleRequestString(Context), 0)
+            ProcessRequest(Context, Me.RequestState)
+        Catch ex As Exception
+            EventLog.WriteEntry("CylaTia", "ProcessAsyncHttpRequest incurred an error: " & ex.Message)
+            Context.Response.StatusCode = 500
+            Me.RequestState = New AsyncHttpRequestState(Nothing, 0)
+        End Try
 
         ' On EventResponse the native library does not reply yet. The response bytes hold the
         ' ASCII Id it will later pass to EventResponseHandler, and the request is parked under
@@ -152,6 +162,8 @@ Public Class AsyncHttpRequest
                 AsyncRequestManager.getInstance.RegisterPendingRequest(Id, Me)
             Else
                 EventLog.WriteEntry("CylaTia", "ProcessAsyncHttpRequest:: RequestState.Response Is Nothing")
+                Context.Response.StatusCode = 500
+                CompleteAsyncResponse()
             End If
         Else
             CompleteAsyncResponse()
@@ -167,8 +179,13 @@ Public Class AsyncHttpRequest
 
     Public Sub CompleteAsyncResponse()
         ' The response must be written before the callback runs, because ASP.NET ends the request
-        ' once the callback is invoked.
-        ProcessResponse(Context, RequestState)
+        ' once the callback is invoked. A response that can't be written is answered with a 500.
+        Try
+            ProcessResponse(Context, RequestState)
+        Catch ex As Exception
+            EventLog.WriteEntry("CylaTia", "CompleteAsyncResponse incurred an error: " & ex.Message)
+            Context.Response.StatusCode = 500
+        End Try
         _IsCompleted = True
         Callback.Invoke(Me)
     End Sub
@@ -352,8 +369,8 @@ Public Class AsyncHttpRequest
     End Function
 
     Private Shared Function URLMatches(ByRef sURL As String, sURLCondition As String) As Boolean
-        Dim sURL_UpperCase As String = UCase(sURL)
-        ' Case-insensitive substring match anywhere in the full URL, including host and query.
+        Dim sURL_UpperCase As String = UCase(New Uri(sURL).AbsolutePath)
+        ' Case-insensitive substring match in the URL's path; the host and query are not searched.
         Return sURL_UpperCase.Contains(UCase(sURLCondition))
     End Function
 

@@ -100,7 +100,7 @@ End Sub
                 ' Valid credentials would be an email address and a password. This is what is given to web service so
                 ' simply try logging in as SysAdmin and returning if this succeeds
 
-                res = cred.Split(":"c)
+                res = cred.Split(New Char() {":"c}, 2)
 
                 Dim account, login, pass As String
 

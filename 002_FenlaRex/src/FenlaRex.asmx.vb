@@ -98,9 +98,9 @@ Public Class Domain
 
         oDomain.AccountName = AccountName
         oDomain.DomainName = DomainName
-        oDomain.Status = -1
-        oDomain.DomainRedirectionHosts = ""
-        oDomain.DomainRedirectionStatus = -1
+        oDomain.Status = Status
+        oDomain.DomainRedirectionHosts = DomainRedirectionHosts
+        oDomain.DomainRedirectionStatus = DomainRedirectionStatus
 
         iResult = 0
 
@@ -110,19 +110,20 @@ Public Class Domain
             oResult = 1
             Do
                 iResult = iResult + 1
-                If iResult > Top + MaxLength Then
+                If MaxLength <> -1 And iResult > Top + MaxLength Then
+                    oResult = 2
                     Exit Do
                 End If
 
-                If MaxLength <> -1 And iResult >= Top Then
+                If iResult > Top Then
                     olist.Add(oDomain.Clone())
                 End If
 
                 oDomain.AccountName = AccountName
                 oDomain.DomainName = DomainName
-                oDomain.Status = -1
-                oDomain.DomainRedirectionHosts = ""
-                oDomain.DomainRedirectionStatus = -1
+                oDomain.Status = Status
+                oDomain.DomainRedirectionHosts = DomainRedirectionHosts
+                oDomain.DomainRedirectionStatus = DomainRedirectionStatus
 
             Loop While 1 = oDomain.FindNextDomain
 
@@ -307,11 +308,12 @@ Public Class Group
 
             Do
                 iResult = iResult + 1
-                If iResult > Top + MaxLength Then
+                If MaxLength <> -1 And iResult > Top + MaxLength Then
+                    oResult = 2
                     Exit Do
                 End If
 
-                If MaxLength <> -1 And iResult >= Top Then
+                If iResult > Top Then
                     olist.Add(oGroup.Clone())
                 End If
 
@@ -457,9 +459,9 @@ Public Class Directory
 
         oDirectory.Account = Postoffice
         oDirectory.DisplayName = DisplayName
-        oDirectory.DirectoryEntryID = ""
-        oDirectory.DirectoryLocatorID = ""
-        oDirectory.EntryType = 1
+        oDirectory.DirectoryEntryID = DirectoryEntryID
+        oDirectory.DirectoryLocatorID = DirectoryLocatorID
+        oDirectory.EntryType = EntryType
         oDirectory.MailAddress = MailAddress
 
         iResult = 0
@@ -471,19 +473,20 @@ Public Class Directory
 
             Do
                 iResult = iResult + 1
-                If iResult > Top + MaxLength Then
+                If MaxLength <> -1 And iResult > Top + MaxLength Then
+                    oResult = 2
                     Exit Do
                 End If
 
-                If MaxLength <> -1 And iResult >= Top Then
+                If iResult > Top Then
                     olist.Add(oDirectory.Clone())
                 End If
 
                 oDirectory.Account = Postoffice
                 oDirectory.DisplayName = DisplayName
-                oDirectory.DirectoryEntryID = ""
-                oDirectory.DirectoryLocatorID = ""
-                oDirectory.EntryType = 1
+                oDirectory.DirectoryEntryID = DirectoryEntryID
+                oDirectory.DirectoryLocatorID = DirectoryLocatorID
+                oDirectory.EntryType = EntryType
                 oDirectory.MailAddress = MailAddress
 
             Loop While 1 = oDirectory.FindNextDirectory
@@ -686,11 +689,12 @@ Public Class AddressMap
 
             Do
                 iResult = iResult + 1
-                If iResult > Top + MaxLength Then
+                If MaxLength <> -1 And iResult > Top + MaxLength Then
+                    oResult = 2
                     Exit Do
                 End If
 
-                If MaxLength <> -1 And iResult >= Top Then
+                If iResult > Top Then
                     olist.Add(oaddressmap.Clone())
                 End If
 

@@ -111,8 +111,8 @@ Public Class List
             ListList = 1
             Do
                 retVal += 1
-                If retVal > Top + MaxLength Then Exit Do
-                If Not (MaxLength = -1) And retVal >= Top Then
+                If Not (MaxLength = -1) And retVal > Top + MaxLength Then ListList = 2 : Exit Do
+                If retVal > Top Then
                     result.Add(itemObject.Clone())
                 End If
 

@@ -100,8 +100,8 @@ Public Class ListMember
             ListListMember = 1
             Do
                 retVal += 1
-                If retVal > Top + MaxLength Then Exit Do
-                If Not (MaxLength = -1) And retVal >= Top Then
+                If Not (MaxLength = -1) And retVal > Top + MaxLength Then ListListMember = 2 : Exit Do
+                If retVal > Top Then
                     result.Add(memberObject.Clone())
                 End If
                 memberObject.AccountName = PostOffice

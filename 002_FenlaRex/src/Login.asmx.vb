@@ -95,7 +95,7 @@ Public Class Login
         ObjectProperties.Password = ""
         ObjectProperties.Rights = ""
         ObjectProperties.Status = (-1)
-        ObjectProperties.UserName = Username + "@" + PostOffice
+        ObjectProperties.UserName = If(Username.Contains("@"), Username, Username + "@" + PostOffice)
 
         GetLoginObjectProperties = ObjectProperties.GetLogin()
     End Function
@@ -113,14 +113,14 @@ Public Class Login
         itemObject.Password = ""
         itemObject.Rights = ""
         itemObject.Status = (-1)
-        itemObject.UserName = Username + "@" + PostOffice
+        itemObject.UserName = If(Username.Contains("@"), Username, Username + "@" + PostOffice)
         retVal = 0
         If (itemObject.FindFirstLogin() = 1) Then
             ListLogin = 1
             Do
                 retVal += 1
-                If retVal > Top + MaxLength Then Exit Do
-                If Not (MaxLength = -1) And retVal >= Top Then
+                If Not (MaxLength = -1) And retVal > Top + MaxLength Then ListLogin = 2 : Exit Do
+                If retVal > Top Then
                     result.Add(itemObject.Clone())
                 End If
 
@@ -132,7 +132,7 @@ Public Class Login
                 itemObject.Password = ""
                 itemObject.Rights = ""
                 itemObject.Status = (-1)
-                itemObject.UserName = Username + "@" + PostOffice
+                itemObject.UserName = If(Username.Contains("@"), Username, Username + "@" + PostOffice)
 
             Loop Until itemObject.FindNextLogin() <> 1
             ObjectList = result.ToArray

@@ -119,10 +119,11 @@ Public Class Mailbox
             ReturnCode = 1
             Do
                 Cnt += 1
-                If Cnt > (Top + MaxLength) Then
+                If MaxLength <> -1 And Cnt > (Top + MaxLength) Then
+                    ReturnCode = 2
                     Exit Do
                 End If
-                If MaxLength <> -1 And Cnt >= Top Then
+                If Cnt > Top Then
                     MailboxList.Add(c.Clone())
                 End If
                 'Clean

@@ -18,12 +18,14 @@ Public Class HostTests
     Public Sub WebServicesAreGuarded()
         Const Service As String = "WebServices/PostOffice.asmx"
         B.Soap("Login", "AddLogin", "PostOffice", "example", "Username", "clerk", "Password", "secret", "Description", "", "Status", 1, "Rights", "USER")
+        B.Soap("Login", "AddLogin", "PostOffice", "example", "Username", "root", "Password", "pass:word", "Description", "", "Status", 1, "Rights", "SYSADMIN")
         Dim Challenge = B.Send(HttpMethod.Get, Service)
         Assert.Equal(HttpStatusCode.Unauthorized, Challenge.StatusCode)
         Assert.StartsWith("Basic", Challenge.Headers.WwwAuthenticate.ToString())
         Assert.Equal(HttpStatusCode.Forbidden, B.Send(HttpMethod.Get, Service, Credentials:="admin@example:wrong").StatusCode)
         Assert.Equal(HttpStatusCode.Forbidden, B.Send(HttpMethod.Get, Service, Credentials:="clerk@example:secret").StatusCode)
         Assert.Equal(HttpStatusCode.OK, B.Send(HttpMethod.Get, Service, Credentials:="admin@example:secret").StatusCode)
+        Assert.Equal(HttpStatusCode.OK, B.Send(HttpMethod.Get, Service, Credentials:="root@example:pass:word").StatusCode)
         B.SetRegistry("SOFTWARE\CylaTia\CylaTia\Administration", "Web Services", 0)
         Try
             Assert.Equal(HttpStatusCode.Forbidden, B.Send(HttpMethod.Get, Service, Credentials:="admin@example:secret").StatusCode)
