@@ -53,8 +53,6 @@ End Sub
 
         Dim ext As String = System.Web.VirtualPathUtility.GetExtension(strPath)
 
-        Dim _return As Boolean = False
-
         ' A request counts as a web-service call only when its path contains WEBSERVICES and its
         ' extension contains .ASMX, both compared case-insensitively; every other request passes
         ' through untouched.
@@ -65,46 +63,42 @@ End Sub
             Return True
 
         End If
-        Return _return
+        Return False
 
     End Function
     Public Function WebServicesEnabled() As Boolean
         ' Only a stored value of exactly 1 enables web services; a missing value reads as 0 and
         ' disables them.
-        Dim _return As Boolean = CylaTia.Administration.RegistryAccess.GetRegistryLong("SOFTWARE\CylaTia\CylaTia\Administration", "Web Services", 0) = 1
-
-        Return _return
+        Return CylaTia.Administration.RegistryAccess.GetRegistryLong("SOFTWARE\CylaTia\CylaTia\Administration", "Web Services", 0) = 1
 
     End Function
     Private Function ValidHTTPCredentials(ByVal HTTPCredentials As String) As Boolean
 
 
-        Dim _return As Boolean = False
+        Dim AuthorizationParts(), CredentialParts() As String
 
-        Dim pwd(), res() As String
-
-        pwd = Split(HTTPCredentials, " ")
+        AuthorizationParts = Split(HTTPCredentials, " ")
 
 
         ' Any exception here yields False: a header with no second part, invalid base64, or a
         ' decoded value with no colon.
         Try
-            If pwd(0) = "Basic" Then
+            If AuthorizationParts(0) = "Basic" Then
 
                 ' Convert from base64
 
                 Dim cred As String = System.Text.Encoding.UTF8.GetString( _
-                       Convert.FromBase64String(pwd(1)))
+                       Convert.FromBase64String(AuthorizationParts(1)))
 
 
                 ' Valid credentials would be an email address and a password. This is what is given to web service so
                 ' simply try logging in as SysAdmin and returning if this succeeds
 
-                res = cred.Split(New Char() {":"c}, 2)
+                CredentialParts = cred.Split(New Char() {":"c}, 2)
 
                 Dim account, login, pass As String
 
-                ' Group 1 is the user and group 2 the account, split at the first \, @ or /. For
+                ' The group "user" is the login and "domain" the account, split at the first \, @ or /. For
                 ' example, "user@domain" gives login "user" and account "domain". With no
                 ' separator, both values stay empty and the check fails.
                 Dim regex As New System.Text.RegularExpressions.Regex( _
@@ -112,8 +106,8 @@ End Sub
                        System.Text.RegularExpressions.RegexOptions.Singleline)
 
 
-                login = res(0)
-                pass = res(1)
+                login = CredentialParts(0)
+                pass = CredentialParts(1)
                 account = ""
 
                 Dim match As System.Text.RegularExpressions.Match = regex.Match(login)
@@ -122,8 +116,8 @@ End Sub
 
                 If gc.Count >= 2 Then
 
-                    login = gc.Item(1).Value
-                    account = gc.Item(2).Value
+                    login = gc.Item("user").Value
+                    account = gc.Item("domain").Value
 
                 End If
 
@@ -144,11 +138,9 @@ End Sub
                         .LastSuccessfulLogin = -1
                         .LoginAttempts = -1
 
-                        Dim l As Long = .GetLogin
-
                         ' Succeeds only when GetLogin returns 1 and Rights still reads SYSADMIN
                         ' after the call.
-                        Return l = 1 And .Rights = "SYSADMIN"
+                        Return .GetLogin = 1 And .Rights = "SYSADMIN"
 
 
                     End With
@@ -163,7 +155,7 @@ End Sub
 
         End Try
 
-        Return _return
+        Return False
     End Function
 
     Private Sub Application_BeginRequest(ByVal source As Object, _
@@ -183,14 +175,14 @@ End Sub
                 Dim request As HttpRequest = context.Request
 
 
-                Dim sSecurity As String = request.Headers.Item("Authorization")
+                Dim sAuthorization As String = request.Headers.Item("Authorization")
 
                 ' An empty header gets the same 401 challenge as a missing one, not a 403.
-                If String.IsNullOrEmpty(sSecurity) = False Then
+                If String.IsNullOrEmpty(sAuthorization) = False Then
 
                     ' Header present, verify it
 
-                    If ValidHTTPCredentials(sSecurity) = False Then
+                    If ValidHTTPCredentials(sAuthorization) = False Then
                         response.Clear()
                         response.Buffer = True
                         response.Status = "403 Forbidden"
