@@ -95,7 +95,7 @@ Public Class AsyncRequestManager
                 ' data the entry stays registered, so a later event with the same Id can still
                 ' complete it.
                 If ResponseDataAvailable Then
-                    CType(Request, AsyncHttpRequest).CompleteEventDrivenResponse(iReturn, ResponseBuffer)
+                    Request.CompleteEventDrivenResponse(iReturn, ResponseBuffer)
                     Requests.Remove(Id)
                     IISDebugWriter.WriteDebugString("Pending request completed for key: " & Id & ". Item expunged, new Dictionary Length: " & Requests.Count)
                 Else
@@ -144,7 +144,7 @@ Public Class AsyncHttpRequest
     Private Sub ProcessAsyncHttpRequest(ByVal _State_NotUsed As Object)
         ' A failure here leaves an empty state, so the request is still completed, with a 500.
         Try
-            Me.RequestState = New AsyncHttpRequestState(AssembleRequestString(Context), 0)
+            Me.RequestState = New AsyncHttpRequestState(AssembleRequest(Context), 0)
             ProcessRequest(Context, Me.RequestState)
         Catch ex As Exception
             EventLog.WriteEntry("CylaTia", "ProcessAsyncHttpRequest incurred an error: " & ex.Message)
@@ -202,7 +202,7 @@ Public Class AsyncHttpRequest
 
 
     Public Shared Sub ProcessSyncHttpRequest(ByVal Context As HttpContext)
-        Dim State As New AsyncHttpRequestState(AssembleRequestString(Context), 0)
+        Dim State As New AsyncHttpRequestState(AssembleRequest(Context), 0)
         ProcessRequest(Context, State)
         If State.Result = AsyncHttpRequestState.ProcessHttpMessageResponseCode.EventResponse Then
             ' The sync path cannot wait for a deferred reply, so an event-driven result throws
@@ -216,7 +216,6 @@ Public Class AsyncHttpRequest
 
     Public Shared Sub ProcessRequest(ByVal Context As HttpContext, ByVal State As AsyncHttpRequestState)
 
-        Dim request As HttpRequest = Context.Request
         Dim response As HttpResponse = Context.Response
 
         Dim sURL As String = Context.Request.Url.ToString
@@ -255,7 +254,6 @@ Public Class AsyncHttpRequest
     End Sub
 
     Private Shared Sub ProcessResponse(ByVal Context As HttpContext, ByVal State As AsyncHttpRequestState)
-        Dim request As HttpRequest = Context.Request
         Dim response As HttpResponse = Context.Response
 
         Dim sResponse As String
@@ -263,21 +261,21 @@ Public Class AsyncHttpRequest
 
         If State.Response IsNot Nothing Then
 
-            Dim newSeparator As Byte() = New Byte(3) {Asc(vbCr), Asc(vbLf), Asc(vbCr), Asc(vbLf)}
+            Dim HeaderBodySeparator As Byte() = New Byte(3) {Asc(vbCr), Asc(vbLf), Asc(vbCr), Asc(vbLf)}
 
             Dim body As Byte() = Nothing    'If there is an ContentBody.... it will go here...
             ' This is the index of the blank line, so it is also the header length. For "HTTP/1.1
             ' 200 OK" CRLF CRLF "abc", it is 15, the body starts at 19, and the body length is 3.
-            Dim bodylen As Integer = FindSequenceInArray(State.Response, newSeparator)
+            Dim headerLength As Integer = FindSequenceInArray(State.Response, HeaderBodySeparator)
 
             ' Not found (-1), or a separator at position 0, treats the whole buffer as headers and
             ' writes no body.
-            If bodylen <= 0 Then
+            If headerLength <= 0 Then
                 'did not find HTTP message body
                 sResponse = Encoding.ASCII.GetString(State.Response)
             Else
-                sResponse = Encoding.ASCII.GetString(State.Response, 0, bodylen)
-                Dim bodyStart As Integer = bodylen + newSeparator.Length
+                sResponse = Encoding.ASCII.GetString(State.Response, 0, headerLength)
+                Dim bodyStart As Integer = headerLength + HeaderBodySeparator.Length
                 Dim bodyLength As Integer = State.Response.Length - bodyStart
                 If bodyLength > 0 Then
                     ReDim body(bodyLength - 1)
@@ -289,17 +287,17 @@ Public Class AsyncHttpRequest
             ' loop.
             Dim Lines() As String = sResponse.Split(New String() {vbCr, vbLf, vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
 
-            Dim PositionLineString As String = Lines(0)
+            Dim StatusLine As String = Lines(0)
 
             ' For "HTTP/1.1 200 OK" the code runs from 9 to 12, giving "200" and description "OK".
             ' A status line with no second space gives -1 here, and Substring throws.
-            Dim insPad As Integer = PositionLineString.IndexOf(" ") + 1 'The Beginng of the STATUSCODE
-            Dim spcPos As Integer = PositionLineString.IndexOf(" ", insPad) 'End of the Code section
-            Dim codeLen As Integer = spcPos - insPad
-            Dim responseCode As String = PositionLineString.Substring(insPad, codeLen)
+            Dim codeStart As Integer = StatusLine.IndexOf(" ") + 1
+            Dim codeEnd As Integer = StatusLine.IndexOf(" ", codeStart)
+            Dim codeLen As Integer = codeEnd - codeStart
+            Dim responseCode As String = StatusLine.Substring(codeStart, codeLen)
             Dim responseCodeInt As Integer = Integer.Parse(responseCode)
-            Dim responseDescriptionStartPos As Integer = spcPos + 1
-            Dim responseDescription As String = PositionLineString.Substring(responseDescriptionStartPos)
+            Dim responseDescriptionStartPos As Integer = codeEnd + 1
+            Dim responseDescription As String = StatusLine.Substring(responseDescriptionStartPos)
 
             response.StatusCode = responseCodeInt
             response.StatusDescription = responseDescription
@@ -308,9 +306,9 @@ Public Class AsyncHttpRequest
             ' ": " is also skipped, since delimPos must be above 0.
             For Each CurrentLine As String In Lines
 
-                Dim delimPos As Long = CurrentLine.IndexOf(HeaderNameValueDelimiter)
+                Dim delimPos As Integer = CurrentLine.IndexOf(HeaderNameValueDelimiter)
                 If delimPos > 0 Then
-                    Dim Start As Long = delimPos + HeaderNameValueDelimiter.Length
+                    Dim Start As Integer = delimPos + HeaderNameValueDelimiter.Length
                     Dim name As String = CurrentLine.Substring(0, delimPos)
                     Dim value As String = CurrentLine.Substring(Start)
 
@@ -374,9 +372,8 @@ Public Class AsyncHttpRequest
         Return sURL_UpperCase.Contains(UCase(sURLCondition))
     End Function
 
-    Private Shared Function AssembleRequestString(ByVal Context As HttpContext) As Byte()
+    Private Shared Function AssembleRequest(ByVal Context As HttpContext) As Byte()
         Dim request As HttpRequest = Context.Request
-        Dim response As HttpResponse = Context.Response
 
         ' Every occurrence of "/default.aspx" is removed before the URL is forwarded.
         Dim RequestString As String = request.RawUrl.Replace("/default.aspx", "")
@@ -402,7 +399,7 @@ Public Class AsyncHttpRequest
         ' The body is read in one call, starting right after the header bytes.
         request.InputStream.Read(Content, RequestHeaders.Length, request.InputStream.Length)
 
-        AssembleRequestString = Content
+        AssembleRequest = Content
     End Function
 
     Private Shared Function FindSequenceInArray(ByVal list() As Byte, ByVal value() As Byte) As Integer
