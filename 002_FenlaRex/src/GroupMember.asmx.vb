@@ -46,7 +46,7 @@ Public Class GroupMember
 
     <WebMethod(Description:="Add a Group Member. Returns 1 if the Group Member was successfully added, otherwise returns 0 if it already exists.")> _
     Public Function AddGroupMember(ByVal PostOffice As String, ByVal Group As String, ByVal MemberAddress As String) As Long
-        Dim memberObject As New cylatia.administration.groupmember
+        Dim memberObject As New CylaTia.Administration.GroupMember
         Dim g As New Group()
 
         memberObject.Postoffice = PostOffice
@@ -68,7 +68,7 @@ Public Class GroupMember
 
     <WebMethod(Description:="Retrieve the properties of an existing Group Member. Returns 1 if the Group Member exists, otherwise returns 0.")> _
     Public Function GetGroupMemberObjectProperties(ByVal PostOffice As String, ByVal Group As String, ByVal MemberAddress As String, ByRef ObjectProperties As CylaTia.Administration.GroupMember) As Long
-        ObjectProperties = New cylatia.administration.groupmember
+        ObjectProperties = New CylaTia.Administration.GroupMember
 
         ObjectProperties.Postoffice = PostOffice
         ObjectProperties.Mailbox = Group
@@ -82,7 +82,7 @@ Public Class GroupMember
     Public Function ListGroupMember(ByRef ObjectList() As CylaTia.Administration.GroupMember, ByVal PostOffice As String, ByVal Group As String, ByVal MemberAddress As String, ByVal Top As Long, ByVal MaxLength As Long) As Long
         Dim retVal As Long
         Dim result As New System.Collections.Generic.List(Of CylaTia.Administration.GroupMember)
-        Dim memberObject As New cylatia.administration.groupmember
+        Dim memberObject As New CylaTia.Administration.GroupMember
 
         memberObject.Postoffice = PostOffice
         memberObject.Mailbox = Group
@@ -110,7 +110,7 @@ Public Class GroupMember
 
     <WebMethod(Description:="Remove an existing Group Member. Returns 1 if the Group Member was successfully removed, otherwise returns 0 if the Group Member doesn't exist.")> _
     Public Function RemoveGroupMember(ByVal PostOffice As String, ByVal Group As String, ByVal MemberAddress As String) As Long
-        Dim mbrObj As New cylatia.administration.groupmember
+        Dim mbrObj As New CylaTia.Administration.GroupMember
         mbrObj.Postoffice = PostOffice
         mbrObj.Mailbox = Group
         mbrObj.Address = MemberAddress
@@ -124,7 +124,7 @@ Public Class GroupMember
 
     <WebMethod(Description:="Update an existing Group Member. Returns 1 if the Group Member was successfully updated, otherwise returns 0 if the Group Member doesn't exist.")> _
     Public Function EditGroupMember(ByVal PostOffice As String, ByVal Group As String, ByVal MemberAddress As String, ByVal NewMemberAddress As String, ByVal NewPostoffice As String, ByVal NewGroup As String) As Long
-        Dim memberObject As New cylatia.administration.groupmember
+        Dim memberObject As New CylaTia.Administration.GroupMember
         Dim g As New Group()
 
         memberObject.Postoffice = PostOffice

@@ -46,7 +46,7 @@ Public Class List
 
     <WebMethod(Description:="Add a new List. A Status value of 1 will enable the List, while a Status value of 0 will disable it. A ListType value of 1 represents a moderated List, while a ListType value of 0 represents an unmoderated List. Returns 1 if the List was added successfully, otherwise returns 0 if the List already exists.")> _
     Public Function AddList(ByVal Postoffice As String, ByVal ListName As String, ByVal Description As String, ByVal Status As Long, ByVal ListType As Long, ByVal ModeratorAddress As String, ByVal DefaultAddress As String) As Long
-        Dim listObject As New cylatia.administration.list
+        Dim listObject As New CylaTia.Administration.List
 
         listObject.AccountName = Postoffice
         listObject.ListName = ListName
@@ -85,8 +85,8 @@ Public Class List
         ObjectProperties.AccountName = Postoffice
         ObjectProperties.ListName = ListName
         ObjectProperties.Description = ""
-        ObjectProperties.ListStatus = (-1)
-        ObjectProperties.ListType = (-1)
+        ObjectProperties.ListStatus = -1
+        ObjectProperties.ListType = -1
         ObjectProperties.ModeratorAddress = ""
         ObjectProperties.ListAddress = ""
         Return ObjectProperties.GetList()
@@ -95,13 +95,13 @@ Public Class List
     Public Function ListList(ByRef ObjectList() As CylaTia.Administration.List, ByVal Postoffice As String, ByVal ListName As String, ByVal Top As Long, ByVal MaxLength As Long) As Long
         Dim retVal As Long
         Dim result As New System.Collections.Generic.List(Of CylaTia.Administration.List)
-        Dim itemObject As New cylatia.administration.list
+        Dim itemObject As New CylaTia.Administration.List
 
         itemObject.AccountName = Postoffice
         itemObject.ListName = ListName
         itemObject.Description = ""
-        itemObject.ListStatus = (-1)
-        itemObject.ListType = (-1)
+        itemObject.ListStatus = -1
+        itemObject.ListType = -1
         itemObject.ModeratorAddress = ""
         itemObject.ListAddress = ""
 
@@ -119,8 +119,8 @@ Public Class List
                 itemObject.AccountName = Postoffice
                 itemObject.ListName = ListName
                 itemObject.Description = ""
-                itemObject.ListStatus = (-1)
-                itemObject.ListType = (-1)
+                itemObject.ListStatus = -1
+                itemObject.ListType = -1
                 itemObject.ModeratorAddress = ""
                 itemObject.ListAddress = ""
 
@@ -143,13 +143,13 @@ Public Class List
         ByVal NewFooterAnnotation As String, _
         ByVal NewModeratorAddress As String, _
         ByVal NewDefaultAddress As String) As Long
-        Dim listObject As New cylatia.administration.list
+        Dim listObject As New CylaTia.Administration.List
 
         listObject.AccountName = Postoffice
         listObject.ListName = ListName
         listObject.Description = ""
-        listObject.ListStatus = (-1)
-        listObject.ListType = (-1)
+        listObject.ListStatus = -1
+        listObject.ListType = -1
         listObject.ModeratorAddress = ""
         listObject.ListAddress = ""
 
@@ -171,34 +171,34 @@ Public Class List
                                         NewFooterAnnotation, _
                                         NewModeratorAddress, _
                                         NewDefaultAddress, _
-                                        (-1), _
+                                        -1, _
                                         "(Nil)", _
-                                        (-1), _
+                                        -1, _
                                         "(Nil)", _
-                                        (-1), _
+                                        -1, _
                                         "(Nil)", _
-                                        (-1), _
+                                        -1, _
                                         "(Nil)", _
                                         "(Nil)", _
-                                        (-1), _
+                                        -1, _
                                         "(Nil)", _
-                                        (-1), _
+                                        -1, _
                                         "(Nil)", _
-                                        (-1), _
-                                        (-1), _
-                                        (-1), _
-                                        (-1), _
-                                        (-1), _
+                                        -1, _
+                                        -1, _
+                                        -1, _
+                                        -1, _
+                                        -1, _
                                         "(Nil)", _
-                                        (-1), _
+                                        -1, _
                                         "(Nil)", _
-                                        (-1), _
-                                        (-1), _
-                                        (-1), _
-                                        (-1), _
-                                        (-1), _
-                                        (-1), _
-                                        (-1))
+                                        -1, _
+                                        -1, _
+                                        -1, _
+                                        -1, _
+                                        -1, _
+                                        -1, _
+                                        -1)
 
         listObject = Nothing
 
@@ -246,13 +246,13 @@ Public Class List
         ByVal NewDigestSchedulingMode As Long, _
         ByVal NewDigestSchedulingInterval As Long, _
         ByVal NewFromAddressMode As Long) As Long
-        Dim listObject As New cylatia.administration.list
+        Dim listObject As New CylaTia.Administration.List
 
         listObject.AccountName = Postoffice
         listObject.ListName = ListName
         listObject.Description = ""
-        listObject.ListStatus = (-1)
-        listObject.ListType = (-1)
+        listObject.ListStatus = -1
+        listObject.ListType = -1
         listObject.ModeratorAddress = ""
         listObject.ListAddress = ""
 
@@ -326,12 +326,12 @@ Public Class List
 
     <WebMethod(Description:="Remove an existing List. Returns 1 if List successfully removed, otherwise returns 0")> _
     Public Function RemoveList(ByVal Postoffice As String, ByVal ListName As String) As Long
-        Dim listObject As New cylatia.administration.list
+        Dim listObject As New CylaTia.Administration.List
         listObject.AccountName = Postoffice
         listObject.ListName = ListName
         listObject.Description = ""
-        listObject.ListStatus = (-1)
-        listObject.ListType = (-1)
+        listObject.ListStatus = -1
+        listObject.ListType = -1
         listObject.ModeratorAddress = ""
         listObject.ListAddress = ""
 
@@ -342,7 +342,7 @@ Public Class List
     <WebMethod(Description:="Get the header text for a List.")> _
     Public Function GetHeader(ByVal Postoffice As String, ByVal ListName As String) As String
         Dim retVal As String
-        Dim listObject As New cylatia.administration.list
+        Dim listObject As New CylaTia.Administration.List
 
         retVal = listObject.GetHeader(Postoffice, ListName)
 
@@ -353,7 +353,7 @@ Public Class List
     <WebMethod(Description:="Get the footer text for a List.")> _
     Public Function GetFooter(ByVal Postoffice As String, ByVal ListName As String) As String
         Dim retVal As String
-        Dim listObject As New cylatia.administration.list
+        Dim listObject As New CylaTia.Administration.List
 
         retVal = listObject.GetFooter(Postoffice, ListName)
 
@@ -363,7 +363,7 @@ Public Class List
 
     <WebMethod(Description:="Set the header text for a List.")> _
     Public Function SetHeader(ByVal Postoffice As String, ByVal ListName As String, ByVal ListHeader As String) As Long
-        Dim listObject As New cylatia.administration.list
+        Dim listObject As New CylaTia.Administration.List
 
         SetHeader = listObject.SetHeader(Postoffice, ListName, ListHeader)
 
@@ -372,7 +372,7 @@ Public Class List
 
     <WebMethod(Description:="Set the footer text for a List.")> _
     Public Function SetFooter(ByVal Postoffice As String, ByVal ListName As String, ByVal ListFooter As String) As Long
-        Dim listObject As New cylatia.administration.list
+        Dim listObject As New CylaTia.Administration.List
 
         SetFooter = listObject.SetFooter(Postoffice, ListName, ListFooter)
 

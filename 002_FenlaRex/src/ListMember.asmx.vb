@@ -69,12 +69,12 @@ Public Class ListMember
 
     <WebMethod(Description:="Retrieve the properties of an existing List Member. Returns 1 if the List Member exists, otherwise returns 0.")> _
     Public Function GetListMemberObjectProperties(ByVal PostOffice As String, ByVal ListName As String, ByVal ListMemberAddress As String, ByRef ObjectProperties As CylaTia.Administration.ListMember) As Long
-        ObjectProperties = New cylatia.administration.listmember
+        ObjectProperties = New CylaTia.Administration.ListMember
         ObjectProperties.AccountName = PostOffice
         ObjectProperties.ListName = ListName
         ObjectProperties.Address = ListMemberAddress
-        ObjectProperties.Status = (-1)
-        ObjectProperties.ListMemberType = (-1)
+        ObjectProperties.Status = -1
+        ObjectProperties.ListMemberType = -1
         Dim ListObj As New List()
 
         If (ListObj.GetList(PostOffice, ListName) = 1) Then
@@ -87,7 +87,7 @@ Public Class ListMember
     Public Function ListListMember(ByRef ObjectList() As CylaTia.Administration.ListMember, ByVal PostOffice As String, ByVal ListName As String, ByVal ListMemberAddress As String, ByVal Status As Long, ByVal ListMemberType As Long, ByVal Top As Long, ByVal MaxLength As Long) As Long
         Dim retVal As Long
         Dim result As New System.Collections.Generic.List(Of CylaTia.Administration.ListMember)
-        Dim memberObject As New cylatia.administration.listmember
+        Dim memberObject As New CylaTia.Administration.ListMember
 
         memberObject.AccountName = PostOffice
         memberObject.ListName = ListName
@@ -122,8 +122,8 @@ Public Class ListMember
         memberObject.AccountName = PostOffice
         memberObject.ListName = ListName
         memberObject.Address = ListMemberAddress
-        memberObject.Status = (-1)
-        memberObject.ListMemberType = (-1)
+        memberObject.Status = -1
+        memberObject.ListMemberType = -1
 
         If (ListObj.GetList(PostOffice, ListName) = 1) Then
             RemoveListMember = memberObject.RemoveListMember

@@ -46,7 +46,7 @@ Public Class Login
 
     <WebMethod(Description:="Add a new Login. Returns 1 if the Login was successfully added, otherwise returns 0 if it already exists.")> _
     Public Function AddLogin(ByVal PostOffice As String, ByVal Username As String, ByVal Password As String, ByVal Description As String, ByVal Status As Long, ByVal Rights As String) As Long
-        Dim loginObj = New cylatia.administration.login
+        Dim loginObj = New CylaTia.Administration.Login
         loginObj.Account = PostOffice
 
         If Username.Contains("@") Then
@@ -55,12 +55,12 @@ Public Class Login
             loginObj.UserName = Username + "@" + PostOffice
         End If
         loginObj.Description = ""
-        loginObj.LastAttempt = (-1)
-        loginObj.LastSuccessfulLogin = (-1)
-        loginObj.LoginAttempts = (-1)
+        loginObj.LastAttempt = -1
+        loginObj.LastSuccessfulLogin = -1
+        loginObj.LoginAttempts = -1
         loginObj.Password = ""
         loginObj.Rights = ""
-        loginObj.Status = (-1)
+        loginObj.Status = -1
 
         If loginObj.GetLogin() = 0 Then
             loginObj.Description = Description
@@ -87,14 +87,14 @@ Public Class Login
 
     <WebMethod(Description:="Gets the Properties of a Login")> _
     Public Function GetLoginObjectProperties(ByVal PostOffice As String, ByVal Username As String, ByRef ObjectProperties As CylaTia.Administration.Login) As Long
-        ObjectProperties = New cylatia.administration.login
+        ObjectProperties = New CylaTia.Administration.Login
         ObjectProperties.Account = PostOffice
-        ObjectProperties.LastAttempt = (-1)
-        ObjectProperties.LastSuccessfulLogin = (-1)
-        ObjectProperties.LoginAttempts = (-1)
+        ObjectProperties.LastAttempt = -1
+        ObjectProperties.LastSuccessfulLogin = -1
+        ObjectProperties.LoginAttempts = -1
         ObjectProperties.Password = ""
         ObjectProperties.Rights = ""
-        ObjectProperties.Status = (-1)
+        ObjectProperties.Status = -1
         ObjectProperties.UserName = If(Username.Contains("@"), Username, Username + "@" + PostOffice)
 
         GetLoginObjectProperties = ObjectProperties.GetLogin()
@@ -104,15 +104,15 @@ Public Class Login
     Public Function ListLogin(ByRef ObjectList() As CylaTia.Administration.Login, ByVal PostOffice As String, ByVal Username As String, ByVal Top As Long, ByVal MaxLength As Long) As Long
         Dim retVal As Long
         Dim result As New System.Collections.Generic.List(Of CylaTia.Administration.Login)
-        Dim itemObject As New cylatia.administration.login
+        Dim itemObject As New CylaTia.Administration.Login
 
         itemObject.Account = PostOffice
-        itemObject.LastAttempt = (-1)
-        itemObject.LastSuccessfulLogin = (-1)
-        itemObject.LoginAttempts = (-1)
+        itemObject.LastAttempt = -1
+        itemObject.LastSuccessfulLogin = -1
+        itemObject.LoginAttempts = -1
         itemObject.Password = ""
         itemObject.Rights = ""
-        itemObject.Status = (-1)
+        itemObject.Status = -1
         itemObject.UserName = If(Username.Contains("@"), Username, Username + "@" + PostOffice)
         retVal = 0
         If (itemObject.FindFirstLogin() = 1) Then
@@ -126,12 +126,12 @@ Public Class Login
 
                 itemObject.Account = PostOffice
                 itemObject.Description = ""
-                itemObject.LastAttempt = (-1)
-                itemObject.LastSuccessfulLogin = (-1)
-                itemObject.LoginAttempts = (-1)
+                itemObject.LastAttempt = -1
+                itemObject.LastSuccessfulLogin = -1
+                itemObject.LoginAttempts = -1
                 itemObject.Password = ""
                 itemObject.Rights = ""
-                itemObject.Status = (-1)
+                itemObject.Status = -1
                 itemObject.UserName = If(Username.Contains("@"), Username, Username + "@" + PostOffice)
 
             Loop Until itemObject.FindNextLogin() <> 1
@@ -141,14 +141,14 @@ Public Class Login
 
     <WebMethod(Description:="Remove an existing Login. Returns 1 if the Login was successfully removed, otherwise returns 0.")> _
     Public Function RemoveLogin(ByVal PostOffice As String, ByVal Username As String) As Long
-        Dim loginObj = New cylatia.administration.login
+        Dim loginObj = New CylaTia.Administration.Login
         loginObj.Account = PostOffice
-        loginObj.LastAttempt = (-1)
-        loginObj.LastSuccessfulLogin = (-1)
-        loginObj.LoginAttempts = (-1)
+        loginObj.LastAttempt = -1
+        loginObj.LastSuccessfulLogin = -1
+        loginObj.LoginAttempts = -1
         loginObj.Password = ""
         loginObj.Rights = ""
-        loginObj.Status = (-1)
+        loginObj.Status = -1
 
         If Username.Contains("@") Then
             loginObj.UserName = Username
@@ -161,15 +161,15 @@ Public Class Login
 
     <WebMethod(Description:="Update an existing Login. Returns 1 if the Login was successfully updated, otherwise returns 0.")> _
     Public Function EditLogin(ByVal PostOffice As String, ByVal Username As String, ByVal NewPostOffice As String, ByVal NewUsername As String, ByVal NewPassword As String, ByVal NewStatus As Long, ByVal NewDescription As String, ByVal NewRights As String) As Long
-        Dim loginObj = New cylatia.administration.login
+        Dim loginObj = New CylaTia.Administration.Login
 
         loginObj.Account = PostOffice
-        loginObj.LastAttempt = (-1)
-        loginObj.LastSuccessfulLogin = (-1)
-        loginObj.LoginAttempts = (-1)
+        loginObj.LastAttempt = -1
+        loginObj.LastSuccessfulLogin = -1
+        loginObj.LoginAttempts = -1
         loginObj.Password = ""
         loginObj.Rights = ""
-        loginObj.Status = (-1)
+        loginObj.Status = -1
 
         If Username.Contains("@") Then
             loginObj.UserName = Username
@@ -186,9 +186,9 @@ Public Class Login
             NewPassword, _
             NewPostOffice, _
             NewDescription, _
-            (0), _
-            (0), _
-            (0), _
+            0, _
+            0, _
+            0, _
             NewRights)
         loginObj = Nothing
     End Function
