@@ -89,7 +89,7 @@ Public Class Domain
       ByVal Top As Long, _
       ByVal MaxLength As Long) As Long
 
-        Dim iResult As Long
+        Dim Cnt As Long
         Dim oResult As Long = 0
         Dim olist As New System.Collections.Generic.List(Of CylaTia.Administration.Domain)
         Dim oDomain As CylaTia.Administration.Domain
@@ -102,20 +102,20 @@ Public Class Domain
         oDomain.DomainRedirectionHosts = DomainRedirectionHosts
         oDomain.DomainRedirectionStatus = DomainRedirectionStatus
 
-        iResult = 0
+        Cnt = 0
 
 
         If 1 = oDomain.FindFirstDomain Then
 
             oResult = 1
             Do
-                iResult = iResult + 1
-                If MaxLength <> -1 And iResult > Top + MaxLength Then
+                Cnt = Cnt + 1
+                If MaxLength <> -1 And Cnt > Top + MaxLength Then
                     oResult = 2
                     Exit Do
                 End If
 
-                If iResult > Top Then
+                If Cnt > Top Then
                     olist.Add(oDomain.Clone())
                 End If
 
@@ -287,7 +287,7 @@ Public Class Group
      ByVal Top As Long, _
      ByVal MaxLength As Long) As Long
 
-        Dim iResult As Long
+        Dim Cnt As Long
         Dim oResult As Long = 0
         Dim olist As New System.Collections.Generic.List(Of CylaTia.Administration.Group)
         Dim oGroup As CylaTia.Administration.Group
@@ -299,7 +299,7 @@ Public Class Group
         oGroup.GroupStatus = -1
         oGroup.RecipientAddress = ""
 
-        iResult = 0
+        Cnt = 0
 
 
         If 1 = oGroup.FindFirstGroup Then
@@ -307,13 +307,13 @@ Public Class Group
             oResult = 1
 
             Do
-                iResult = iResult + 1
-                If MaxLength <> -1 And iResult > Top + MaxLength Then
+                Cnt = Cnt + 1
+                If MaxLength <> -1 And Cnt > Top + MaxLength Then
                     oResult = 2
                     Exit Do
                 End If
 
-                If iResult > Top Then
+                If Cnt > Top Then
                     olist.Add(oGroup.Clone())
                 End If
 
@@ -450,7 +450,7 @@ Public Class Directory
    ByVal Top As Long, _
    ByVal MaxLength As Long) As Long
 
-        Dim iResult As Long
+        Dim Cnt As Long
         Dim oResult As Long = 0
         Dim olist As New System.Collections.Generic.List(Of CylaTia.Administration.Directory)
         Dim oDirectory As CylaTia.Administration.Directory
@@ -464,7 +464,7 @@ Public Class Directory
         oDirectory.EntryType = EntryType
         oDirectory.MailAddress = MailAddress
 
-        iResult = 0
+        Cnt = 0
 
 
         If 1 = oDirectory.FindFirstDirectory Then
@@ -472,13 +472,13 @@ Public Class Directory
             oResult = 1
 
             Do
-                iResult = iResult + 1
-                If MaxLength <> -1 And iResult > Top + MaxLength Then
+                Cnt = Cnt + 1
+                If MaxLength <> -1 And Cnt > Top + MaxLength Then
                     oResult = 2
                     Exit Do
                 End If
 
-                If iResult > Top Then
+                If Cnt > Top Then
                     olist.Add(oDirectory.Clone())
                 End If
 
@@ -504,8 +504,6 @@ Public Class Directory
         ByVal DirectoryEntryID As String, _
         ByRef ObjectProperties As CylaTia.Administration.Directory) As Long
 
-        Dim fResult As Long = 0
-
         ObjectProperties = New CylaTia.Administration.Directory()
 
         ObjectProperties.Account = PostOffice
@@ -515,9 +513,7 @@ Public Class Directory
         ObjectProperties.EntryType = -1
         ObjectProperties.MailAddress = ""
 
-        fResult = ObjectProperties.GetDirectory()
-
-        Return fResult
+        Return ObjectProperties.GetDirectory()
     End Function
 
     <WebMethod(description:="Remove an existing Directory entry. Returns 1 if the Directory was successfully removed, otherwise returns 0.")> Public Function RemoveDirectory(ByVal PostOffice As String, ByVal MailAddress As String, ByVal DirectoryEntryID As String) As Long
@@ -656,7 +652,7 @@ Public Class AddressMap
     ByVal MaxLength As Long) As Long
 
 
-        Dim iResult As Long
+        Dim Cnt As Long
         Dim oResult As Long = 0
         Dim olist As New System.Collections.Generic.List(Of CylaTia.Administration.AddressMap)
         Dim oaddressmap As CylaTia.Administration.AddressMap
@@ -680,7 +676,7 @@ Public Class AddressMap
         oaddressmap.Scope = Scope
         oaddressmap.Status = Status
 
-        iResult = 0
+        Cnt = 0
 
 
         If 1 = oaddressmap.FindFirstAddressMap Then
@@ -688,13 +684,13 @@ Public Class AddressMap
             oResult = 1
 
             Do
-                iResult = iResult + 1
-                If MaxLength <> -1 And iResult > Top + MaxLength Then
+                Cnt = Cnt + 1
+                If MaxLength <> -1 And Cnt > Top + MaxLength Then
                     oResult = 2
                     Exit Do
                 End If
 
-                If iResult > Top Then
+                If Cnt > Top Then
                     olist.Add(oaddressmap.Clone())
                 End If
 
@@ -733,8 +729,6 @@ Public Class AddressMap
             ByVal Status As Long, _
             ByRef ObjectProperties As CylaTia.Administration.AddressMap) As Long
 
-        Dim fResult As Long = 0
-
         ObjectProperties = New CylaTia.Administration.AddressMap()
 
         ObjectProperties.Account = AccountName
@@ -754,9 +748,7 @@ Public Class AddressMap
         ObjectProperties.Scope = Scope
         ObjectProperties.Status = Status
 
-        fResult = ObjectProperties.GetAddressMap()
-
-        Return fResult
+        Return ObjectProperties.GetAddressMap()
     End Function
 
     <WebMethod(description:="Remove an existing Address Map. Returns 1 if the Address Map was successfully removed, otherwise returns 0 if it doesn't exist.")> Public Function RemoveAddressMap( _

@@ -80,7 +80,7 @@ Public Class GroupMember
 
     <WebMethod(Description:="Returns a list of GroupMember Objects. Returns 0 if failure, 1 if complete, 2 if partial return")> _
     Public Function ListGroupMember(ByRef ObjectList() As CylaTia.Administration.GroupMember, ByVal PostOffice As String, ByVal Group As String, ByVal MemberAddress As String, ByVal Top As Long, ByVal MaxLength As Long) As Long
-        Dim retVal As Long
+        Dim Cnt As Long
         Dim result As New System.Collections.Generic.List(Of CylaTia.Administration.GroupMember)
         Dim memberObject As New CylaTia.Administration.GroupMember
 
@@ -88,14 +88,14 @@ Public Class GroupMember
         memberObject.Mailbox = Group
         memberObject.Address = MemberAddress
 
-        retVal = 0
+        Cnt = 0
 
         If (memberObject.FindFirstGroupMember() = 1) Then
             ListGroupMember = 1
             Do
-                retVal += 1
-                If Not (MaxLength = -1) And retVal > Top + MaxLength Then ListGroupMember = 2 : Exit Do
-                If retVal > Top Then
+                Cnt += 1
+                If Not (MaxLength = -1) And Cnt > Top + MaxLength Then ListGroupMember = 2 : Exit Do
+                If Cnt > Top Then
                     result.Add(memberObject.Clone())
                 End If
 

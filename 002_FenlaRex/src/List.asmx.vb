@@ -93,7 +93,7 @@ Public Class List
     End Function
     <WebMethod(Description:="Returns a list of List Objects. Returns 0 if failure, 1 if complete, 2 if partial return")> _
     Public Function ListList(ByRef ObjectList() As CylaTia.Administration.List, ByVal Postoffice As String, ByVal ListName As String, ByVal Top As Long, ByVal MaxLength As Long) As Long
-        Dim retVal As Long
+        Dim Cnt As Long
         Dim result As New System.Collections.Generic.List(Of CylaTia.Administration.List)
         Dim itemObject As New CylaTia.Administration.List
 
@@ -105,14 +105,14 @@ Public Class List
         itemObject.ModeratorAddress = ""
         itemObject.ListAddress = ""
 
-        retVal = 0
+        Cnt = 0
 
         If (itemObject.FindFirstList() = 1) Then
             ListList = 1
             Do
-                retVal += 1
-                If Not (MaxLength = -1) And retVal > Top + MaxLength Then ListList = 2 : Exit Do
-                If retVal > Top Then
+                Cnt += 1
+                If Not (MaxLength = -1) And Cnt > Top + MaxLength Then ListList = 2 : Exit Do
+                If Cnt > Top Then
                     result.Add(itemObject.Clone())
                 End If
 
@@ -347,7 +347,7 @@ Public Class List
         retVal = listObject.GetHeader(Postoffice, ListName)
 
         listObject = Nothing
-        Return CStr(retVal)
+        Return retVal
     End Function
 
     <WebMethod(Description:="Get the footer text for a List.")> _
@@ -358,7 +358,7 @@ Public Class List
         retVal = listObject.GetFooter(Postoffice, ListName)
 
         listObject = Nothing
-        Return CStr(retVal)
+        Return retVal
     End Function
 
     <WebMethod(Description:="Set the header text for a List.")> _

@@ -3,7 +3,6 @@ Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports CylaTia.Administration
 Imports Microsoft.VisualBasic
-Imports FenlaRex.List
 Imports System.Collections
 Imports System.Collections.Generic
 
@@ -85,7 +84,7 @@ Public Class ListMember
 
     <WebMethod(Description:="Returns a list of ListMember Objects. Returns 0 if failure, 1 if complete, 2 if partial return")> _
     Public Function ListListMember(ByRef ObjectList() As CylaTia.Administration.ListMember, ByVal PostOffice As String, ByVal ListName As String, ByVal ListMemberAddress As String, ByVal Status As Long, ByVal ListMemberType As Long, ByVal Top As Long, ByVal MaxLength As Long) As Long
-        Dim retVal As Long
+        Dim Cnt As Long
         Dim result As New System.Collections.Generic.List(Of CylaTia.Administration.ListMember)
         Dim memberObject As New CylaTia.Administration.ListMember
 
@@ -95,13 +94,13 @@ Public Class ListMember
         memberObject.Status = Status
         memberObject.ListMemberType = ListMemberType
 
-        retVal = 0
+        Cnt = 0
         If (memberObject.FindFirstListMember() = 1) Then
             ListListMember = 1
             Do
-                retVal += 1
-                If Not (MaxLength = -1) And retVal > Top + MaxLength Then ListListMember = 2 : Exit Do
-                If retVal > Top Then
+                Cnt += 1
+                If Not (MaxLength = -1) And Cnt > Top + MaxLength Then ListListMember = 2 : Exit Do
+                If Cnt > Top Then
                     result.Add(memberObject.Clone())
                 End If
                 memberObject.AccountName = PostOffice

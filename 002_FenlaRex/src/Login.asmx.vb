@@ -102,7 +102,7 @@ Public Class Login
 
     <WebMethod(Description:="Returns a list of Login Objects. Returns 0 if failure, 1 if complete, 2 if partial return")> _
     Public Function ListLogin(ByRef ObjectList() As CylaTia.Administration.Login, ByVal PostOffice As String, ByVal Username As String, ByVal Top As Long, ByVal MaxLength As Long) As Long
-        Dim retVal As Long
+        Dim Cnt As Long
         Dim result As New System.Collections.Generic.List(Of CylaTia.Administration.Login)
         Dim itemObject As New CylaTia.Administration.Login
 
@@ -114,13 +114,13 @@ Public Class Login
         itemObject.Rights = ""
         itemObject.Status = -1
         itemObject.UserName = If(Username.Contains("@"), Username, Username + "@" + PostOffice)
-        retVal = 0
+        Cnt = 0
         If (itemObject.FindFirstLogin() = 1) Then
             ListLogin = 1
             Do
-                retVal += 1
-                If Not (MaxLength = -1) And retVal > Top + MaxLength Then ListLogin = 2 : Exit Do
-                If retVal > Top Then
+                Cnt += 1
+                If Not (MaxLength = -1) And Cnt > Top + MaxLength Then ListLogin = 2 : Exit Do
+                If Cnt > Top Then
                     result.Add(itemObject.Clone())
                 End If
 
