@@ -47,7 +47,6 @@ Public Module ItemPropertyManager
 
         Dim PropList As System.Collections.Generic.List(Of ItemProperty)
         PropList = New System.Collections.Generic.List(Of ItemProperty)
-        Dim PropSet As Boolean = False
         'Build the new array
         For Each p In Props
             If Not (p.Name = PropName) Then
