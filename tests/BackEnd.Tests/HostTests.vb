@@ -5,7 +5,7 @@ Imports System.Text
 Imports Xunit
 
 ' MEIISModule in front of the web services, and MEIISHandler answering through the HTTPMailLib
-' stand-in (jobs 16-18 and 21), through the started back end.
+' stand-in, through the started back end.
 <Collection("Back end")>
 Public Class HostTests
     Private ReadOnly B As BackEnd

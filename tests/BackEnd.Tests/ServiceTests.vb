@@ -1,6 +1,6 @@
 Imports Xunit
 
-' One test a job of the web services (jobs 1-14), called over SOAP through the started back end.
+' The web services, each called over SOAP through the started back end.
 <Collection("Back end")>
 Public Class ServiceTests
     Private ReadOnly B As BackEnd
