@@ -5,4 +5,4 @@ set -eu
 cd "$(dirname "$0")"
 mkdir -p stubs/HTTPMailLib/bin
 gcc -shared -fPIC -O2 -Wall -o stubs/HTTPMailLib/bin/HTTPMailLib.DLL stubs/HTTPMailLib/HTTPMailLib.c -lpthread
-dotnet build -nologo -v quiet 002_FenlaRex/src/FenlaRex.vbproj
+dotnet build -nologo -v quiet FenlaRex/src/FenlaRex.vbproj

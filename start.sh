@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Starts the back end on loopback: nginx on $BACKEND_PORT hands every request over FastCGI to one
-# fastcgi-mono-server4 on $BACKEND_FASTCGI_PORT, serving / from 001_CylaTiaWebIIS/src and
-# /WebServices from 002_FenlaRex/src. Its settings, with their defaults:
+# fastcgi-mono-server4 on $BACKEND_FASTCGI_PORT, serving / from CylaTiaWebIIS/src and
+# /WebServices from FenlaRex/src. Its settings, with their defaults:
 #   BACKEND_PORT=8080  BACKEND_FASTCGI_PORT=9000  BACKEND_RUN=./run (configuration, logs, process ids)
 #   CYLATIA_STORE=$BACKEND_RUN/store.xml       the administration store (stubs/CylaTia.Administration)
 #   MONO_REGISTRY_PATH=$BACKEND_RUN/registry   Mono's registry (HKEY_LOCAL_MACHINE)
@@ -41,7 +41,7 @@ http {
 }
 CONF
 
-fastcgi-mono-server4 --applications="/:$top/001_CylaTiaWebIIS/src,/WebServices:$top/002_FenlaRex/src" \
+fastcgi-mono-server4 --applications="/:$top/CylaTiaWebIIS/src,/WebServices:$top/FenlaRex/src" \
     --socket="tcp:127.0.0.1:$BACKEND_FASTCGI_PORT" > "$BACKEND_RUN/fastcgi.log" 2>&1 < /dev/null &
 echo $! > "$BACKEND_RUN/fastcgi.pid"
 for i in $(seq 300); do
