@@ -20,8 +20,8 @@ Public Class BackEnd
     Public ReadOnly Run As String = Path.Combine(Path.GetTempPath(), "backend-" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Url As String
     Public ReadOnly Client As New HttpClient With {.Timeout = TimeSpan.FromMinutes(3)}
-    Private ReadOnly Port As Integer = FreePort()
-    Private ReadOnly FastCgiPort As Integer = FreePort()
+    Public ReadOnly Port As Integer = FreePort()
+    Public ReadOnly FastCgiPort As Integer = FreePort()
 
     Private Shared ReadOnly Namespaces As New Dictionary(Of String, String) From {
         {"FenlaRex", "http://tempuri.org/FenlaRex/Domain"}, {"Group", "http://cylatia.com/FenlaRex/Group"},

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.Net.Http
+Imports System.Net.Sockets
 Imports System.Text
 Imports Xunit
 
@@ -65,6 +66,16 @@ Public Class HostTests
         Assert.Equal("POST /Microsoft-Server-ActiveSync?Cmd=Ping&User=joe HTTP/1.1" & vbCrLf & "ping", Answer.Content.ReadAsStringAsync().Result)
         Dim Events As String = String.Concat(IO.Directory.GetFiles(Path.Combine(B.Run, "eventlog"), "*.log", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText))
         Assert.Contains("Pending request completed for key: Ping", Events)
+    End Sub
+
+    <Fact>
+    Public Sub StopReturnsOnceNothingListensOnThePorts()
+        Dim Stopped As New BackEnd()
+        Stopped.Dispose()
+        For Each Port As Integer In {Stopped.Port, Stopped.FastCgiPort}
+            Dim Client As New TcpClient()
+            Assert.Throws(Of SocketException)(Sub() Client.Connect(IPAddress.Loopback, Port))
+        Next
     End Sub
 
 End Class
